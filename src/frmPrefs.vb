@@ -23,7 +23,7 @@ Public Class frmPrefs
 		End If
 		If iBSetRegKey(Registry.CurrentUser, "Software\Evleria\synoVan\Config", "Port", txtPort.Text) = True Then
 		End If
-		Me.Dispose()
+		Me.Close()
 		' Nothing here passes the new values to running code, hence the restart notice.
 		MsgBox("Restart synoVan for changes to take affect.", MsgBoxStyle.OkOnly + MsgBoxStyle.Information, "synoVan")
 	End Sub
