@@ -37,8 +37,7 @@ Public Class frmPrefs
 		txtExten.Text = iBGetRegKey(Registry.CurrentUser, "Software\Evleria\synoVan\Config", "Exten", "")
 		txtSecret.Text = iBGetRegKey(Registry.CurrentUser, "Software\Evleria\synoVan\Config", "Secret", "")
         txtServer.Text = iBGetRegKey(Registry.CurrentUser, "Software\Evleria\synoVan\Config", "Server", "")
-		' Missing values load as empty strings, which replaces the designer's default text,
-		' including the port's 5038.
-		txtPort.Text = iBGetRegKey(Registry.CurrentUser, "Software\Evleria\synoVan\Config", "Port", "")
+		' A missing port shows the manager interface's usual 5038; the other missing values load as empty strings.
+		txtPort.Text = iBGetRegKey(Registry.CurrentUser, "Software\Evleria\synoVan\Config", "Port", "5038")
 	End Sub
 End Class
