@@ -154,8 +154,7 @@ Public Class frmMain
             ' read as three colon-separated fields, e.g. "x: 201: 5551234" shows "Phone: 5551234"
             ' when Exten is "201".
             arrMsg = mRT.Split(vbCr)
-            strCID = arrMsg(3).Trim
-            arrMsg = strCID.Split(":")
+            arrMsg = arrMsg(3).Trim.Split(":")
             If arrMsg(1).Trim = Exten Then
                 strCID = "Phone: " & arrMsg(2).Trim
                 Invalidate()
