@@ -11,6 +11,8 @@ Imports Microsoft.Win32
 Public Class JobTests
     Implements IDisposable
 
+    Private Shared ReadOnly Names() As String = {"Server", "Port", "Exten", "Secret"}
+
     Public Sub New()
         Registry.CurrentUser.DeleteSubKeyTree(frmMain.KeyName, False)
     End Sub
@@ -137,17 +139,13 @@ Public Class JobTests
     Private Shared Sub Save(ByVal ParamArray values() As String)
         Using key As RegistryKey = Registry.CurrentUser.CreateSubKey(frmMain.KeyName)
             For i As Integer = 0 To 3
-                If values(i) IsNot Nothing Then key.SetValue(Names()(i), values(i))
+                If values(i) IsNot Nothing Then key.SetValue(Names(i), values(i))
             Next
         End Using
     End Sub
 
     Private Shared Function Saved() As String()
-        Return Names().Select(Function(name) iBGetRegKey(Registry.CurrentUser, frmMain.KeyName, name, "")).ToArray()
-    End Function
-
-    Private Shared Function Names() As String()
-        Return {"Server", "Port", "Exten", "Secret"}
+        Return Names.Select(Function(name) iBGetRegKey(Registry.CurrentUser, frmMain.KeyName, name, "")).ToArray()
     End Function
 
     Private Shared Sub Announce(ByVal stream As NetworkStream, ByVal exten As String, ByVal number As String)
