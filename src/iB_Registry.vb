@@ -4,13 +4,14 @@ Module iB_Registry
 ''' an empty string reads the same as a missing one.
 ''' </summary>
 Public Function iBGetRegKey(ByVal Type As Microsoft.Win32.RegistryKey, ByVal SubKey As String, ByVal KeyName As String, Optional ByVal Def As String = "") As String
-Dim X As Microsoft.Win32.RegistryKey
+Dim X As Microsoft.Win32.RegistryKey = Nothing
 Try
 	X = Type.OpenSubKey(SubKey)
 	iBGetRegKey = X.GetValue(KeyName).ToString()
 	X.Close()
 	X = Nothing
 Catch ex As Exception
+	If X IsNot Nothing Then X.Close()
 	X = Nothing
 	iBGetRegKey = Def.ToString()
 End Try
@@ -29,7 +30,7 @@ Catch ex As Exception
 End Try
 End Function
 Public Function iBSetRegKey(ByVal Type As Microsoft.Win32.RegistryKey, ByVal SubKey As String, ByVal KeyName As String, ByVal KeyValue As String) As Boolean
-Dim X As Microsoft.Win32.RegistryKey
+Dim X As Microsoft.Win32.RegistryKey = Nothing
 Try
 	' The key is opened writable. If the subkey is missing, the call on X throws and the Catch
 	' takes over.
@@ -39,10 +40,9 @@ Try
 	X = Nothing
 	iBSetRegKey = True
 Catch ex As Exception
-	'Attempt to create key.
-	If iBGetRegKey(Type, SubKey, KeyName, "") = "" Then
-		iBCreateRegKey(Type, SubKey)
-		iBSetRegKey(Type, SubKey, KeyName, KeyValue)
+	'Attempt to create the key if it is missing, then write once more.
+	If X Is Nothing Then
+		If iBCreateRegKey(Type, SubKey) Then iBSetRegKey = iBSetRegKey(Type, SubKey, KeyName, KeyValue)
 		X = Nothing
 	Else
 		MsgBox("Error: " & Type.ToString & """" & ex.Message & """" & vbLf & vbCr & SubKey & "\" & KeyName, MsgBoxStyle.Critical + MsgBoxStyle.OkOnly, "Registry Client::iBSetRegKey")

@@ -125,6 +125,10 @@ Public Class JobTests
         iBSetRegKey(Registry.CurrentUser, subKey, "Name", "value")
         Assert.Equal("value", iBGetRegKey(Registry.CurrentUser, subKey, "Name"))
         Assert.Equal("default", iBGetRegKey(Registry.CurrentUser, subKey, "Missing", "default"))
+        ' A write that keeps failing, here for a name longer than the registry takes, is reported once.
+        Using Answer(Sub(errorBox As Form) errorBox.Close())
+            Assert.False(iBSetRegKey(Registry.CurrentUser, subKey, New String("n"c, 300), "value"))
+        End Using
         Assert.True(iBDeleteRegKey(Registry.CurrentUser, frmMain.KeyName))
         Assert.True(Registry.CurrentUser.OpenSubKey(frmMain.KeyName) Is Nothing)
     End Sub
