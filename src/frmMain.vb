@@ -53,7 +53,7 @@ Public Class frmMain
         Dim g As Graphics = pe.Graphics
 
         '************************************
-        DrawGradient(Color.White, Color.Orange, LinearGradientMode.Vertical)
+        DrawGradient(g, Color.White, Color.Orange, LinearGradientMode.Vertical)
         '************************************
         Dim b As Brush = Brushes.Gray              'To shade letters
         Dim txt As Brush = Brushes.Black
@@ -73,17 +73,16 @@ Public Class frmMain
         g.DrawString(strCID, f, txt, x, y) ' Center text on screen
         '************************************
 
-        g.Dispose()
+        f.Dispose()
     End Sub
 
     'Draw the gradient for the back of the form
-    Private Sub DrawGradient(ByVal color1 As Color, ByVal color2 As Color, ByVal mode As LinearGradientMode)
+    Private Sub DrawGradient(ByVal formGraphics As Graphics, ByVal color1 As Color, ByVal color2 As Color, ByVal mode As LinearGradientMode)
         Dim rect = New RectangleF(0, 0, Width, Height)
         Dim linGrBrush As New LinearGradientBrush(rect, color1, color2, mode)
-        Dim formGraphics As Graphics = CreateGraphics()
 
         formGraphics.FillRectangle(linGrBrush, New RectangleF(0, 0, Width, Height))
-        formGraphics.Dispose()
+        linGrBrush.Dispose()
     End Sub
 #End Region
 
@@ -132,8 +131,8 @@ Public Class frmMain
 
 
     ''' <summary>
-    ''' Only the first matching event in a chunk is handled. Its closing blank line must arrive in
-    ''' the same chunk.
+    ''' Only the first matching event in a chunk is handled. One whose closing blank line is not in
+    ''' the same chunk, or with too few lines or fields, is skipped.
     ''' </summary>
     Private Sub UpdateStatus(ByVal Data As String, ByVal Totalbytes As Integer)
         ' parses data and updates the status control
@@ -149,16 +148,18 @@ Public Class frmMain
         If mST > -1 Then
             mRT = Data.Substring(mST)
             mRS = mRT.IndexOf(vbCrLf & vbCrLf)
+            If mRS < 0 Then Exit Sub
             mRT = Data.Substring(mST, mRS)
             ' The parts keep their leading line feed, which Trim removes. The fourth line must
             ' read as three colon-separated fields, e.g. "x: 201: 5551234" shows "Phone: 5551234"
             ' when Exten is "201".
             arrMsg = mRT.Split(vbCr)
+            If arrMsg.Length < 4 Then Exit Sub
             arrMsg = arrMsg(3).Trim.Split(":")
-            If arrMsg(1).Trim = Exten Then
+            If arrMsg.Length > 2 AndAlso arrMsg(1).Trim = Exten Then
                 strCID = "Phone: " & arrMsg(2).Trim
-                Invalidate()
-                comeHere()
+                Invoke(New MethodInvoker(AddressOf Invalidate))
+                Invoke(New MethodInvoker(AddressOf comeHere))
             End If
             mRT = Nothing
             arrMsg = Nothing
@@ -187,37 +188,38 @@ Public Class frmMain
 
     Private Sub SlideDown()
         'Move down to the bottom of the screen
-        TopMost = False
+        Invoke(New MethodInvoker(Sub() TopMost = False))
         Dim Y As Integer
         ' If the window is already at the bottom, this runs once and leaves it there.
         For Y = Me.Top To Screen.PrimaryScreen.WorkingArea.Height Step 1
-            Me.Top = Y
+            Invoke(New MethodInvoker(Sub() Me.Top = Y))
             System.Threading.Thread.Sleep(3)
-            Invalidate()
+            Invoke(New MethodInvoker(AddressOf Invalidate))
         Next
 
     End Sub
 
     Private Sub SlideUp()
-        Me.Top = System.Windows.Forms.Screen.PrimaryScreen.WorkingArea.Height
-        TopMost = False
+        Invoke(New MethodInvoker(Sub() Me.Top = System.Windows.Forms.Screen.PrimaryScreen.WorkingArea.Height))
+        Invoke(New MethodInvoker(Sub() TopMost = False))
         'Move here from the Bottom of the screen
         Dim Y As Integer
         ' One pixel every 3 ms. A 40-pixel-tall window takes 41 steps, at least 123 ms.
         For Y = System.Windows.Forms.Screen.PrimaryScreen.WorkingArea.Height To System.Windows.Forms.Screen.PrimaryScreen.WorkingArea.Height - Me.Height Step -1
-            Me.Top = Y
+            Invoke(New MethodInvoker(Sub() Me.Top = Y))
             System.Threading.Thread.Sleep(3)
-            Invalidate()
+            Invoke(New MethodInvoker(AddressOf Invalidate))
         Next
 
         ' Raised above other windows only after it is fully shown.
-        TopMost = True
+        Invoke(New MethodInvoker(Sub() TopMost = True))
     End Sub
 
 #Region "Thread calls"
     Private Sub comeHere()
-        ' Restarts the 7000 ms countdown to goAway. The timer is never turned off, so goAway
+        ' Restarts the 7000 ms countdown to goAway. The timer is never left off, so goAway
         ' repeats on every tick.
+        timerPause.Enabled = False
         timerPause.Enabled = True
         Dim cmThread As Thread
         cmThread = New Thread(AddressOf Me.SlideUp)

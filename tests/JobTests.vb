@@ -14,6 +14,7 @@ Public Class JobTests
     Private Shared ReadOnly Names() As String = {"Server", "Port", "Exten", "Secret"}
 
     Public Sub New()
+        Control.CheckForIllegalCrossThreadCalls = True ' as under a debugger: a form touched off its thread throws
         Registry.CurrentUser.DeleteSubKeyTree(frmMain.KeyName, False)
     End Sub
 
@@ -21,6 +22,8 @@ Public Class JobTests
         For Each f As Form In Application.OpenForms.Cast(Of Form)().ToArray()
             f.Dispose()
         Next
+        ' The disposed forms' handlers of the shared data event go too.
+        GetType(frmMain).GetField("onDataArrivalEvent", BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, Nothing)
         Registry.CurrentUser.DeleteSubKeyTree(frmMain.KeyName, False)
     End Sub
 
@@ -75,12 +78,22 @@ Public Class JobTests
             Assert.Equal("", text.GetValue(main))
             Assert.Equal(area.Height, main.Top)
 
+            ' An event whose closing blank line is still to come is skipped, and later calls still show.
+            Announce(client.GetStream(), "201", "5559999", "")
+            Assert.False(WaitFor(shown, 500))
             Announce(client.GetStream(), "201", "5551234")
             Assert.True(WaitFor(shown, 5000))
             Assert.Equal("Phone: 5551234", text.GetValue(main))
 
             GetType(Control).GetMethod("OnMouseDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(main, {New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0)})
             Assert.True(WaitFor(Function() main.Top = area.Height, 5000))
+
+            ' A call restarts the countdown, so the popup stays up a whole interval after it.
+            main.timerPause.Interval = 3000
+            WaitFor(Function() False, 2000)
+            Announce(client.GetStream(), "201", "5554321")
+            Assert.True(WaitFor(shown, 1000))
+            Assert.False(WaitFor(Function() Not shown(), 1500))
         End Using
         main.Disconnect()
         server.Stop()
@@ -152,9 +165,9 @@ Public Class JobTests
         Return Names.Select(Function(name) iBGetRegKey(Registry.CurrentUser, frmMain.KeyName, name, "")).ToArray()
     End Function
 
-    Private Shared Sub Announce(ByVal stream As NetworkStream, ByVal exten As String, ByVal number As String)
+    Private Shared Sub Announce(ByVal stream As NetworkStream, ByVal exten As String, ByVal number As String, Optional ByVal blankLine As String = vbCrLf)
         Dim bytes() As Byte = Text.Encoding.ASCII.GetBytes("Event: UserEventsynoVan" & vbCrLf & "Privilege: user,all" & vbCrLf &
-            "UserEvent: synoVan" & vbCrLf & "CallerID: " & exten & ": " & number & vbCrLf & vbCrLf)
+            "UserEvent: synoVan" & vbCrLf & "CallerID: " & exten & ": " & number & vbCrLf & blankLine)
         stream.Write(bytes, 0, bytes.Length)
     End Sub
 
