@@ -267,7 +267,7 @@ Public Class frmMain
 
                 If networkStream.DataAvailable = True Then
                     Dim bytes(tcpClient.ReceiveBufferSize) As Byte
-                    networkStream.Read(bytes, 0, CInt(tcpClient.ReceiveBufferSize))
+                    networkStream.Read(bytes, 0, tcpClient.ReceiveBufferSize)
                     Dim strData As String = Encoding.ASCII.GetString(bytes)
                     bytes = Nothing
                     RaiseEvent onDataArrival(strData, strData.Length)

@@ -13,7 +13,7 @@ Try
 Catch ex As Exception
 	If X IsNot Nothing Then X.Close()
 	X = Nothing
-	iBGetRegKey = Def.ToString()
+	iBGetRegKey = Def
 End Try
 End Function
 Public Function iBCreateRegKey(ByVal Type As Microsoft.Win32.RegistryKey, ByVal SubKey As String) As Boolean
@@ -52,16 +52,12 @@ Catch ex As Exception
 End Try
 End Function
 Public Function iBDeleteRegKey(ByVal Type As Microsoft.Win32.RegistryKey, ByVal SubKey As String) As Boolean
-Dim X As Microsoft.Win32.RegistryKey = Nothing
 Try
 	' Removes the subkey together with every key beneath it.
 	Type.DeleteSubKeyTree(SubKey)
-	If X IsNot Nothing Then X.Close()
-	X = Nothing
 	iBDeleteRegKey = True
 Catch ex As Exception
 	iBDeleteRegKey = False
-	X = Nothing
 	MsgBox("Error: " & Type.ToString & """" & ex.Message & """" & vbLf & vbCr & SubKey, MsgBoxStyle.Critical + MsgBoxStyle.OkOnly, "Registry Client::iBDeleteRegKey")
 End Try
 End Function
