@@ -137,23 +137,23 @@ Public Class frmMain
     Private Sub UpdateStatus(ByVal Data As String, ByVal Totalbytes As Integer)
         ' parses data and updates the status control
         Dim Head As String
-        Dim mRT As String
-        Dim mRS As Integer
-        Dim mST As Integer
+        Dim eventText As String
+        Dim eventLength As Integer
+        Dim eventStart As Integer
         Dim arrMsg() As String
 
         Head = "Event: UserEventsynoVan"
-        mST = Data.IndexOf(Head)
+        eventStart = Data.IndexOf(Head)
 
-        If mST > -1 Then
-            mRT = Data.Substring(mST)
-            mRS = mRT.IndexOf(vbCrLf & vbCrLf)
-            If mRS < 0 Then Exit Sub
-            mRT = Data.Substring(mST, mRS)
+        If eventStart > -1 Then
+            eventText = Data.Substring(eventStart)
+            eventLength = eventText.IndexOf(vbCrLf & vbCrLf)
+            If eventLength < 0 Then Exit Sub
+            eventText = Data.Substring(eventStart, eventLength)
             ' The parts keep their leading line feed, which Trim removes. The fourth line must
             ' read as three colon-separated fields, e.g. "x: 201: 5551234" shows "Phone: 5551234"
             ' when Exten is "201".
-            arrMsg = mRT.Split(vbCr)
+            arrMsg = eventText.Split(vbCr)
             If arrMsg.Length < 4 Then Exit Sub
             arrMsg = arrMsg(3).Trim.Split(":")
             If arrMsg.Length > 2 AndAlso arrMsg(1).Trim = Exten Then
@@ -161,7 +161,7 @@ Public Class frmMain
                 Invoke(New MethodInvoker(AddressOf Invalidate))
                 Invoke(New MethodInvoker(AddressOf comeHere))
             End If
-            mRT = Nothing
+            eventText = Nothing
             arrMsg = Nothing
         End If
     End Sub
