@@ -23,7 +23,7 @@ Partial Class frmPrefs
 	Friend WithEvents lblSecret As System.Windows.Forms.Label
 	Friend WithEvents txtSecret As System.Windows.Forms.TextBox
 	Friend WithEvents btnCancel As System.Windows.Forms.Button
-	Friend WithEvents Label1 As System.Windows.Forms.Label
+	Friend WithEvents lblServer As System.Windows.Forms.Label
 	Friend WithEvents txtServer As System.Windows.Forms.TextBox
 	Friend WithEvents lblPort As System.Windows.Forms.Label
 	Friend WithEvents txtPort As System.Windows.Forms.TextBox
@@ -34,7 +34,7 @@ Partial Class frmPrefs
         Me.lblSecret = New System.Windows.Forms.Label
         Me.txtSecret = New System.Windows.Forms.TextBox
         Me.btnCancel = New System.Windows.Forms.Button
-        Me.Label1 = New System.Windows.Forms.Label
+        Me.lblServer = New System.Windows.Forms.Label
         Me.txtServer = New System.Windows.Forms.TextBox
         Me.lblPort = New System.Windows.Forms.Label
         Me.txtPort = New System.Windows.Forms.TextBox
@@ -92,13 +92,13 @@ Partial Class frmPrefs
         Me.btnCancel.TabIndex = 6
         Me.btnCancel.Text = "&Cancel"
         '
-        'Label1
+        'lblServer
         '
-        Me.Label1.Location = New System.Drawing.Point(6, 17)
-        Me.Label1.Name = "Label1"
-        Me.Label1.Size = New System.Drawing.Size(52, 15)
-        Me.Label1.TabIndex = 6
-        Me.Label1.Text = "Server IP"
+        Me.lblServer.Location = New System.Drawing.Point(6, 17)
+        Me.lblServer.Name = "lblServer"
+        Me.lblServer.Size = New System.Drawing.Size(52, 15)
+        Me.lblServer.TabIndex = 6
+        Me.lblServer.Text = "Server IP"
         '
         'txtServer
         '
@@ -133,7 +133,7 @@ Partial Class frmPrefs
         Me.Controls.Add(Me.txtPort)
         Me.Controls.Add(Me.lblPort)
         Me.Controls.Add(Me.txtServer)
-        Me.Controls.Add(Me.Label1)
+        Me.Controls.Add(Me.lblServer)
         Me.Controls.Add(Me.btnCancel)
         Me.Controls.Add(Me.txtSecret)
         Me.Controls.Add(Me.lblSecret)
