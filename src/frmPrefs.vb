@@ -15,14 +15,10 @@ Public Class frmPrefs
 	Private Sub btnOk_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnOk.Click
 		' Each write reports its own failure in a message box. The results are not checked here,
 		' and the form closes either way.
-		If iBSetRegKey(Registry.CurrentUser, "Software\Evleria\synoVan\Config", "Exten", txtExten.Text) = True Then
-		End If
-		If iBSetRegKey(Registry.CurrentUser, "Software\Evleria\synoVan\Config", "Secret", txtSecret.Text) = True Then
-		End If
-		If iBSetRegKey(Registry.CurrentUser, "Software\Evleria\synoVan\Config", "Server", txtServer.Text) = True Then
-		End If
-		If iBSetRegKey(Registry.CurrentUser, "Software\Evleria\synoVan\Config", "Port", txtPort.Text) = True Then
-		End If
+		iBSetRegKey(Registry.CurrentUser, "Software\Evleria\synoVan\Config", "Exten", txtExten.Text)
+		iBSetRegKey(Registry.CurrentUser, "Software\Evleria\synoVan\Config", "Secret", txtSecret.Text)
+		iBSetRegKey(Registry.CurrentUser, "Software\Evleria\synoVan\Config", "Server", txtServer.Text)
+		iBSetRegKey(Registry.CurrentUser, "Software\Evleria\synoVan\Config", "Port", txtPort.Text)
 		Me.Close()
 		' Nothing here passes the new values to running code, hence the restart notice.
 		MsgBox("Restart synoVan for changes to take affect.", MsgBoxStyle.OkOnly + MsgBoxStyle.Information, "synoVan")
