@@ -57,7 +57,7 @@ Public Class frmMain
         '************************************
         Dim b As Brush = Brushes.Gray              'To shade letters
         Dim txt As Brush = Brushes.Black
-        Dim f As New Font("Ariel", 9, FontStyle.Regular)
+        Dim f As New Font("Arial", 9, FontStyle.Regular)
 
         ' Measure string
         Dim sizeText As SizeF = g.MeasureString(strCID, f)
